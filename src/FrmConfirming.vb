@@ -137,8 +137,8 @@ Public Class FrmConfirming
     ''' </summary>
     Public Sub Limpar()
 
-        dtp_UltData.Text = Now
-        dtp_PrData.Text = Now
+        dtp_UltData.Value = Now
+        dtp_PrData.Value = Now
         Cb_Especial.Checked = False
         Tb_Forn_1.Text = ""
         ' The upper supplier bound defaults to nine z's, so the range reaches codes that sort at

@@ -1,0 +1,99 @@
+Imports System.Reflection
+Imports System.Runtime.ExceptionServices
+Imports System.Runtime.InteropServices
+Imports Npgsql
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Test helpers: the test data in the stand-in database, the program's start with a test .isi, and
+''' its message loop with the answers to the windows that a job opens.
+''' </summary>
+Module Ajuda
+    Public ReadOnly Pasta As String = Path.Combine(Path.GetTempPath(), "drameLor-testes")
+    Public Const Ligacao As String = "Host=localhost;Database=dramelor;Username=dramelor;Password=dramelor"
+
+    <DllImport("__Internal")>
+    Private Function mono_runtime_set_main_args(nArgs As Integer, sArgs As String()) As Integer
+    End Function
+
+    Public Function Consulta(sSql As String) As DataTable
+        Dim dt As New DataTable
+        Using oAdaptador As New NpgsqlDataAdapter(sSql, Ligacao)
+            oAdaptador.Fill(dt)
+        End Using
+        Return dt
+    End Function
+
+    ''' <summary>
+    ''' Loads dados.sql: the ERP's test rows, and no isi_CF_SEPA.
+    ''' </summary>
+    Public Sub RepoeDados()
+        Consulta(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "dados.sql")))
+    End Sub
+
+    ''' <summary>
+    ''' Presses keys as a user does, through the X server (xdotool key).
+    ''' </summary>
+    Public Sub Teclas(sTeclas As String)
+        Process.Start("xdotool", "key " & sTeclas).WaitForExit()
+    End Sub
+
+    ''' <summary>
+    ''' The program as "drameLor.exe pasta\drameLor.isi" starts it, before its window is shown.
+    ''' </summary>
+    Public Function Arranca() As FrmConfirming
+        Directory.CreateDirectory(Pasta)
+        mono_runtime_set_main_args(2, {"drameLor.exe", Pasta & "\drameLor.isi"})
+        Return New FrmConfirming
+    End Function
+
+    ''' <summary>
+    ''' Shows frm in the program's own message loop and runs the steps there one at a time, as a
+    ''' user's clicks and keys come. Each message box is closed and its text kept; any other window
+    ''' is handed to responde. The loop ends, closing frm, after the last step or the first failure.
+    ''' </summary>
+    Public Function Corre(frm As Form, responde As Action(Of Form), ParamArray passos() As Action) As List(Of String)
+        Dim lstTextos As New List(Of String)
+        Dim lstVistas As New HashSet(Of Form)
+        Dim nPasso As Integer = 0
+        Dim bOcupado As Boolean = False
+        Dim oErro As Exception = Nothing
+        Dim oRelogio As New Timer With {.Interval = 150}
+        AddHandler oRelogio.Tick, Sub()
+                                      For Each oJanela As Form In Application.OpenForms.Cast(Of Form).ToList
+                                          If oJanela Is frm OrElse Not oJanela.Visible OrElse Not lstVistas.Add(oJanela) Then Continue For
+                                          Dim oTexto As FieldInfo = oJanela.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                          If oTexto IsNot Nothing Then
+                                              lstTextos.Add(CStr(oTexto.GetValue(oJanela)))
+                                              oJanela.Close()
+                                          Else
+                                              responde(oJanela)
+                                          End If
+                                      Next
+                                      ' A window that the program opened by itself (a key's validation) ends first.
+                                      If bOcupado OrElse Application.OpenForms.Count > 1 Then Return
+                                      If nPasso = passos.Length OrElse oErro IsNot Nothing Then
+                                          ' Closing validates the boxes, which may show a message: the tick ends first.
+                                          bOcupado = True
+                                          frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
+                                          Return
+                                      End If
+                                      bOcupado = True
+                                      Try
+                                          passos(nPasso)()
+                                      Catch ex As Exception
+                                          oErro = ex
+                                      End Try
+                                      nPasso += 1
+                                      bOcupado = False
+                                  End Sub
+        oRelogio.Start()
+        Application.Run(frm)
+        Application.DoEvents()
+        oRelogio.Stop()
+        oRelogio.Dispose()
+        If oErro IsNot Nothing Then ExceptionDispatchInfo.Capture(oErro).Throw()
+        Return lstTextos
+    End Function
+End Module
