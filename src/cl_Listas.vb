@@ -30,7 +30,15 @@ Public Class cl_Listas
                 frmLista.Controls.Add(Bt_Cancelar)
                 frmLista.CancelButton = Bt_Cancelar
 
-                If frmLista.ShowDialog() = DialogResult.OK AndAlso Lv_Lista.SelectedItems.Count > 0 Then
+                Dim frmChamador As Form = Form.ActiveForm
+                Dim eResposta As DialogResult = frmLista.ShowDialog(frmChamador)
+                ' The window manager gives the focus back to the caller a moment later; the keys that
+                ' the caller sends next (its TAB) must reach it.
+                Dim dLimite As Date = Now.AddSeconds(2)
+                Do While frmChamador IsNot Nothing AndAlso Form.ActiveForm IsNot frmChamador AndAlso Now < dLimite
+                    Application.DoEvents()
+                Loop
+                If eResposta = DialogResult.OK AndAlso Lv_Lista.SelectedItems.Count > 0 Then
                     Return Lv_Lista.SelectedItems(0).Text
                 End If
             End Using

@@ -33,10 +33,30 @@ Module Ajuda
     End Sub
 
     ''' <summary>
+    ''' Fills the document type and the date range as a user types them.
+    ''' </summary>
+    Public Sub Criterios(frm As FrmConfirming, sTipo As String, sDesde As String, sAte As String)
+        frm.Tb_TpDoc.Text = sTipo
+        frm.dtp_PrData.Value = CDate(sDesde)
+        frm.dtp_UltData.Value = CDate(sAte)
+    End Sub
+
+    ''' <summary>
+    ''' The banks (BncEmp) of the accounts that the list shows.
+    ''' </summary>
+    Public Function Contas(frm As FrmConfirming) As String()
+        Return frm.GridBancos.Table.Records.Select(Function(oConta) oConta.GetValue("BncEmp").ToString).ToArray
+    End Function
+
+    ''' <summary>
     ''' Presses keys as a user does, through the X server (xdotool key).
     ''' </summary>
     Public Sub Teclas(sTeclas As String)
-        Process.Start("xdotool", "key " & sTeclas).WaitForExit()
+        ' "ctrl+l": the modifier is held while the key goes down and up.
+        Dim sPartes() As String = sTeclas.Split("+"c)
+        Dim sModificadores = sPartes.Take(sPartes.Length - 1)
+        Process.Start("xdotool", String.Join(" ", sModificadores.Select(Function(sTecla) "keydown " & sTecla)) & " key " & sPartes.Last & " " &
+                                 String.Join(" ", sModificadores.Select(Function(sTecla) "keyup " & sTecla))).WaitForExit()
     End Sub
 
     ''' <summary>
@@ -58,6 +78,8 @@ Module Ajuda
         Dim lstVistas As New HashSet(Of Form)
         Dim nPasso As Integer = 0
         Dim bOcupado As Boolean = False
+        Dim bFim As Boolean = False
+        Dim nBase As Integer = 0
         Dim oErro As Exception = Nothing
         Dim oRelogio As New Timer With {.Interval = 150}
         AddHandler oRelogio.Tick, Sub()
@@ -65,28 +87,33 @@ Module Ajuda
                                           If oJanela Is frm OrElse Not oJanela.Visible OrElse Not lstVistas.Add(oJanela) Then Continue For
                                           Dim oTexto As FieldInfo = oJanela.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                           If oTexto IsNot Nothing Then
-                                              lstTextos.Add(CStr(oTexto.GetValue(oJanela)))
+                                              If Not bFim Then lstTextos.Add(CStr(oTexto.GetValue(oJanela)))
                                               oJanela.Close()
                                           Else
                                               responde(oJanela)
                                           End If
                                       Next
-                                      ' A window that the program opened by itself (a key's validation) ends first.
-                                      If bOcupado OrElse Application.OpenForms.Count > 1 Then Return
+                                      ' A window that the program opened (its modal loop is on the stack) ends first.
+                                      Dim nProfundidade As Integer = New StackTrace().FrameCount
+                                      If nBase = 0 Then nBase = nProfundidade
+                                      If bFim OrElse bOcupado OrElse frm.IsDisposed OrElse nProfundidade > nBase Then Return
                                       If nPasso = passos.Length OrElse oErro IsNot Nothing Then
                                           ' Closing validates the boxes, which may show a message: the tick ends first.
-                                          bOcupado = True
+                                          bFim = True
                                           frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
                                           Return
                                       End If
+                                      ' The step runs after the tick, so that the windows it opens still get ticks.
                                       bOcupado = True
-                                      Try
-                                          passos(nPasso)()
-                                      Catch ex As Exception
-                                          oErro = ex
-                                      End Try
-                                      nPasso += 1
-                                      bOcupado = False
+                                      frm.BeginInvoke(New MethodInvoker(Sub()
+                                                                            Try
+                                                                                passos(nPasso)()
+                                                                            Catch ex As Exception
+                                                                                oErro = ex
+                                                                            End Try
+                                                                            nPasso += 1
+                                                                            bOcupado = False
+                                                                        End Sub))
                                   End Sub
         oRelogio.Start()
         Application.Run(frm)
