@@ -89,9 +89,9 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
         End Sub
 
         ' A tick counts as soon as it is made, without leaving the cell first.
-        Protected Overrides Sub OnCurrentCellDirtyStateChanged(e As EventArgs)
-            MyBase.OnCurrentCellDirtyStateChanged(e)
-            If IsCurrentCellDirty Then CommitEdit(DataGridViewDataErrorContexts.Commit)
+        Protected Overrides Sub OnCellContentClick(e As DataGridViewCellEventArgs)
+            MyBase.OnCellContentClick(e)
+            If IsCurrentCellInEditMode Then EndEdit()
         End Sub
 
         Protected Overrides Sub OnColumnAdded(e As DataGridViewColumnEventArgs)

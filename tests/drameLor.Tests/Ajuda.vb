@@ -75,24 +75,40 @@ Module Ajuda
     ''' </summary>
     Public Function Corre(frm As Form, responde As Action(Of Form), ParamArray passos() As Action) As List(Of String)
         Dim lstTextos As New List(Of String)
-        Dim lstVistas As New HashSet(Of Form)
+        Dim lstVistas As New Dictionary(Of Form, Integer)
         Dim nPasso As Integer = 0
         Dim bOcupado As Boolean = False
         Dim bFim As Boolean = False
         Dim nBase As Integer = 0
+        Dim oTempo As Stopwatch = Stopwatch.StartNew
         Dim oErro As Exception = Nothing
         Dim oRelogio As New Timer With {.Interval = 150}
         AddHandler oRelogio.Tick, Sub()
-                                      For Each oJanela As Form In Application.OpenForms.Cast(Of Form).ToList
-                                          If oJanela Is frm OrElse Not oJanela.Visible OrElse Not lstVistas.Add(oJanela) Then Continue For
+                                      ' A window is answered when it shows, and again while it stays open (a dialog may
+                                      ' miss an answer given before it is ready, or show the same window again).
+                                      Dim lstAbertas As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(oJanela) oJanela IsNot frm AndAlso oJanela.Visible).ToList
+                                      For Each oJanela As Form In lstVistas.Keys.Except(lstAbertas).ToList
+                                          lstVistas.Remove(oJanela)
+                                      Next
+                                      For Each oJanela As Form In lstAbertas
+                                          Dim nTiques As Integer = 0
+                                          lstVistas.TryGetValue(oJanela, nTiques)
+                                          lstVistas(oJanela) = (nTiques + 1) Mod 20
+                                          If nTiques > 0 Then Continue For
                                           Dim oTexto As FieldInfo = oJanela.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                           If oTexto IsNot Nothing Then
                                               If Not bFim Then lstTextos.Add(CStr(oTexto.GetValue(oJanela)))
                                               oJanela.Close()
                                           Else
-                                              responde(oJanela)
+                                              oJanela.BeginInvoke(responde, oJanela)
                                           End If
                                       Next
+                                      If Not bFim AndAlso oTempo.Elapsed.TotalSeconds > 60 Then
+                                          oErro = New TimeoutException("Passo " & nPasso & " por acabar; janelas: " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(oJanela) oJanela.Text)))
+                                          Application.OpenForms.Cast(Of Form).Where(Function(oJanela) oJanela IsNot frm).ToList.ForEach(Sub(oJanela) oJanela.Close())
+                                          bFim = True
+                                          frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
+                                      End If
                                       ' A window that the program opened (its modal loop is on the stack) ends first.
                                       Dim nProfundidade As Integer = New StackTrace().FrameCount
                                       If nBase = 0 Then nBase = nProfundidade
