@@ -106,13 +106,11 @@ Module Ajuda
                                       If Not bFim AndAlso oTempo.Elapsed.TotalSeconds > 60 Then
                                           oErro = New TimeoutException("Passo " & nPasso & " por acabar; janelas: " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(oJanela) oJanela.Text)))
                                           Application.OpenForms.Cast(Of Form).Where(Function(oJanela) oJanela IsNot frm).ToList.ForEach(Sub(oJanela) oJanela.Close())
-                                          bFim = True
-                                          frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
                                       End If
                                       ' A window that the program opened (its modal loop is on the stack) ends first.
                                       Dim nProfundidade As Integer = New StackTrace().FrameCount
                                       If nBase = 0 Then nBase = nProfundidade
-                                      If bFim OrElse bOcupado OrElse frm.IsDisposed OrElse nProfundidade > nBase Then Return
+                                      If bFim OrElse frm.IsDisposed OrElse (oErro Is Nothing AndAlso (bOcupado OrElse nProfundidade > nBase)) Then Return
                                       If nPasso = passos.Length OrElse oErro IsNot Nothing Then
                                           ' Closing validates the boxes, which may show a message: the tick ends first.
                                           bFim = True
