@@ -39,9 +39,10 @@ Public Class FrmConfirming
     Private Sub FrmConfirming_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
         sCmdLineStr = Command()
         ' Splits at the last backslash into the folder, including the backslash, and the file
-        ' name. An argument with no backslash sets neither. Command() keeps any quotes, and they
-        ' stay in the parts.
+        ' name. An argument with no backslash is the file name alone. Command() keeps any quotes,
+        ' and they stay in the parts.
         If sCmdLineStr > "" Then
+            sFicheiroisi = sCmdLineStr
             For nContador As Integer = Len(sCmdLineStr) To 1 Step -1
                 If Mid(sCmdLineStr, nContador, 1) = "\" Then
                     sPercursoAlt = Mid(sCmdLineStr, 1, nContador)
@@ -1025,7 +1026,7 @@ Public Class FrmConfirming
         Using excelEngine As New ExcelEngine
             'Sets one instance of Excelengine
             Dim excelApplication As IApplication = excelEngine.Excel
-            excelApplication.DefaultVersion = ExcelVersion.Excel97to2003
+            excelApplication.DefaultVersion = ExcelVersion.Excel2007
             'Creates the workbook 
             Dim workbook As IWorkbook = excelApplication.Workbooks.Create(1)
 

@@ -1,6 +1,7 @@
 ' Stand-in for Syncfusion.XlsIO, which needs a paid licence key: keeps the cells that drameLor's
-' form writes and hands them to NPOI on SaveAs, as a BIFF .xls or, for a name ending in .xlsx, as
-' .xlsx. Only the members that the form uses.
+' form writes and hands them to NPOI on SaveAs, in the format of the version that the application
+' had when the workbook was created (BIFF for Excel97to2003), whatever the file name says. Only the
+' members that the form uses.
 Imports System.IO
 Imports NPOI.HSSF.UserModel
 Imports NPOI.XSSF.UserModel
@@ -8,6 +9,7 @@ Imports NPOI.XSSF.UserModel
 Namespace Syncfusion.XlsIO
     Public Enum ExcelVersion
         Excel97to2003
+        Excel2007
     End Enum
 
     Public Interface IApplication
@@ -61,7 +63,7 @@ Namespace Syncfusion.XlsIO
         End Property
 
         Public Function Create(nFolhas As Integer) As IWorkbook Implements IWorkbooks.Create
-            Return New Livro(nFolhas)
+            Return New Livro(nFolhas) With {.Versao = DefaultVersion}
         End Function
     End Class
 
@@ -69,6 +71,7 @@ Namespace Syncfusion.XlsIO
         Implements IWorkbook, IWorksheets
 
         Private ReadOnly lstFolhas As New List(Of Folha)
+        Friend Versao As ExcelVersion
 
         Public Sub New(nFolhas As Integer)
             For nFolha As Integer = 1 To nFolhas
@@ -90,7 +93,7 @@ Namespace Syncfusion.XlsIO
 
         Public Sub SaveAs(sFicheiro As String) Implements IWorkbook.SaveAs
             Dim oLivro As NPOI.SS.UserModel.IWorkbook
-            If sFicheiro.EndsWith(".xlsx", StringComparison.OrdinalIgnoreCase) Then
+            If Versao <> ExcelVersion.Excel97to2003 Then
                 oLivro = New XSSFWorkbook
             Else
                 oLivro = New HSSFWorkbook
