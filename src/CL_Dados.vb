@@ -574,7 +574,7 @@ Public Class CL_Dados
     ''' exists. Any error also returns False, so a failed check is treated as an existing table and
     ''' no creation follows.
     ''' </summary>
-    Public Function ExisteTabela() As Boolean
+    Public Function NaoExisteTabela() As Boolean
         Dim dtm As DataTable
         Dim sSql As String = String.Empty
 

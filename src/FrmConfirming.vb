@@ -1659,7 +1659,7 @@ Public Class FrmConfirming
     End Sub
 
     Public Sub CriaTabelaSepa()
-        If oDados.ExisteTabela Then
+        If oDados.NaoExisteTabela Then
             oDados.CriaTabela()
         End If
         ' The three schema steps run in sequence with no rollback. A failure after the drop leaves
