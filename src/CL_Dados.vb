@@ -320,17 +320,17 @@ Public Class CL_Dados
         Return dt
     End Function
     ''' <summary>
-    ''' With iNovo False, DataSEPA is updated on rows that already exist. With True, new rows are
+    ''' With bNovo False, DataSEPA is updated on rows that already exist. With True, new rows are
     ''' inserted, and the insert fails on a key already present. dtIn needs TpDoc, NumDoc, Serie and
     ''' Ano columns; an empty table gives an empty statement list.
     ''' </summary>
-    Public Function GravaSepa(dtIn As DataTable, iNovo As Boolean) As Boolean
+    Public Function GravaSepa(dtIn As DataTable, bNovo As Boolean) As Boolean
         Dim sSQL As String = String.Empty
         Dim bOK As Boolean = False
         Dim lstSql As New List(Of String)
 
         For Each dr As DataRow In dtIn.Rows
-            If iNovo = False Then
+            If bNovo = False Then
                 sSQL = " UPDATE isi_CF_Sepa "
                 ' Only the date part of the local clock is written, so DataSEPA is stored at
                 ' midnight.
