@@ -8,7 +8,7 @@ Module Variaveis
     Public Const iNumeroAplicacao As Integer = 13
 
     Public myboxAlertBackColor As Color = Color.FromArgb(0, 115, 198)
-    Public myboxAlertForekColor As Color = Color.White
+    Public myboxAlertForeColor As Color = Color.White
 
 
 End Module
