@@ -866,7 +866,7 @@ Public Class FrmConfirming
                 myWriter.WriteString("SEPA")
                 myWriter.WriteEndElement()
                 myWriter.WriteEndElement()
-                myWriter.WriteStartElement("CtqyPurp")
+                myWriter.WriteStartElement("CtgyPurp")
                 myWriter.WriteStartElement("Cd")
                 myWriter.WriteString("SUPP")
                 myWriter.WriteEndElement()
